@@ -6,9 +6,7 @@
 #include <limits.h>
 #include <stdio.h>
 #include <stdlib.h>
-#include <string.h>
 #include <sys/stat.h>
-#include <unistd.h>
 
 typedef struct { char *pDocName; char *pOutputFile; char *pDataType; } DOC_INFO_1;
 typedef struct { char dir[PATH_MAX]; FILE *doc; } Printer;
