@@ -132,28 +132,33 @@ Public Class Printer
         Dim fs As New FileStream(szFileName, FileMode.Open)
         ' Create a BinaryReader on the file.
         Dim br As New BinaryReader(fs)
-        ' Dim an array of bytes large enough to hold the file's contents.
-        Dim bytes As Byte() = New Byte(CInt(fs.Length - 1)) {}
-        Dim bSuccess As Boolean = False
-        ' Your unmanaged pointer.
-        Dim pUnmanagedBytes As New IntPtr(0)
-        Dim nLength As Integer
-        ' WritePrinter takes an Int32 count, so a file larger than Int32.MaxValue bytes throws
-        ' before any data is sent.
-        nLength = Convert.ToInt32(fs.Length)
-        ' Read the contents of the file into the array.
-        bytes = br.ReadBytes(nLength)
-        ' Release the file once its contents have been read.
-        br.Close()
-        ' Allocate some unmanaged memory for those bytes.
-        pUnmanagedBytes = Marshal.AllocCoTaskMem(nLength)
-        ' Copy the managed byte array into the unmanaged array.
-        Marshal.Copy(bytes, 0, pUnmanagedBytes, nLength)
-        ' Send the unmanaged bytes to the printer.
-        bSuccess = SendBytesToPrinter(szPrinterName, pUnmanagedBytes, nLength)
-        ' Free the unmanaged memory that you allocated earlier.
-        Marshal.FreeCoTaskMem(pUnmanagedBytes)
-        Return bSuccess
+        Try
+            ' Dim an array of bytes large enough to hold the file's contents.
+            Dim bytes As Byte() = New Byte(CInt(fs.Length - 1)) {}
+            Dim bSuccess As Boolean = False
+            ' Your unmanaged pointer.
+            Dim pUnmanagedBytes As New IntPtr(0)
+            Dim nLength As Integer
+            ' WritePrinter takes an Int32 count, so a file larger than Int32.MaxValue bytes throws
+            ' before any data is sent.
+            nLength = Convert.ToInt32(fs.Length)
+            ' Read the contents of the file into the array.
+            bytes = br.ReadBytes(nLength)
+            ' Release the file once its contents have been read.
+            br.Close()
+            ' Allocate some unmanaged memory for those bytes.
+            pUnmanagedBytes = Marshal.AllocCoTaskMem(nLength)
+            ' Copy the managed byte array into the unmanaged array.
+            Marshal.Copy(bytes, 0, pUnmanagedBytes, nLength)
+            ' Send the unmanaged bytes to the printer.
+            bSuccess = SendBytesToPrinter(szPrinterName, pUnmanagedBytes, nLength)
+            ' Free the unmanaged memory that you allocated earlier.
+            Marshal.FreeCoTaskMem(pUnmanagedBytes)
+            Return bSuccess
+        Finally
+            ' Sizing or reading can throw before the Close above, so the file is released here too.
+            br.Close()
+        End Try
     End Function ' SendFileToPrinter()
 
 
@@ -172,6 +177,8 @@ Public Class Printer
             imprimi.StartInfo.Arguments = settings.DefaultPageSettings.ToString()
             imprimi.StartInfo.CreateNoWindow = True
             imprimi.Start()
+            ' Releases the Process object's handle; the started program runs on.
+            imprimi.Dispose()
             ' True means only that the process started; the printing itself is not awaited or
             ' checked.
             Return True
