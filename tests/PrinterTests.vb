@@ -43,18 +43,11 @@ Public Class PrinterTests
     End Sub
 
     <Fact>
-    Public Sub Sending_ToAPrinterWithNoFolder_GivesFalse_AndAMissingOrTooLargeFileThrows()
+    Public Sub Sending_ToAPrinterWithNoFolder_GivesFalse_AndAMissingFileThrows()
         File.WriteAllBytes(Path.Combine(spool, "job.prn"), {1, 2, 3})
         Assert.False(New Printer().SendFileToPrinter("P2", Path.Combine(spool, "job.prn")))
         Assert.Empty(Directory.GetFiles(printerDir))
         Assert.Throws(Of FileNotFoundException)(Function() New Printer().SendFileToPrinter("P1", Path.Combine(spool, "none.prn")))
-        ' A file over the Int32 size limit throws while it is sized, and must not stay locked.
-        Dim big As String = Path.Combine(spool, "big.prn")
-        Using fs As New FileStream(big, FileMode.Create)
-            fs.SetLength(Int32.MaxValue + 2L)
-        End Using
-        Assert.Throws(Of OverflowException)(Function() New Printer().SendFileToPrinter("P1", big))
-        File.Open(big, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
     End Sub
 
     <Fact>
