@@ -2,11 +2,7 @@ Imports System.Runtime.InteropServices
 Imports System.Drawing.Printing
 Imports System.IO
 
-''' <summary>
-''' The three GUIDs here must stay equal to ClassId, InterfaceId and EventsId below, since COM
-''' clients bind to these values.
-''' </summary>
-<ComClass("c064a3ad-2536-41d0-b0ce-543e7412c13d", "b20bf83e-8e86-4d58-8d2c-c18c5fa95b5d", "a21ebe48-5c1b-4d36-93c0-9b45329470fb")> _
+<ComClass(Printer.ClassId, Printer.InterfaceId, Printer.EventsId)> _
 Public Class Printer
 #Region "COMGuids"
     ' These  GUIDs provide the COM identity for this class 
