@@ -78,7 +78,6 @@ Public Class Printer
     ' bytes, the function sends those bytes to the print queue.
     ' Returns True on success or False on failure.
     Public Function SendBytesToPrinter(ByVal szPrinterName As String, ByVal pBytes As IntPtr, ByVal dwCount As Int32) As Boolean
-        Dim lastErr As Int32 = 0 ' Last error - in case there was trouble.
         Dim hPrinter As New IntPtr(0)    ' The printer handle.
         Dim dwWritten As Int32 = 0 ' Number of bytes written to the printer.
         Dim di As New DocInfo()   ' Describes your document (name, port, data type).
@@ -108,11 +107,6 @@ Public Class Printer
             End If
             ClosePrinter(hPrinter)
         End If
-        ' If you did not succeed, GetLastError may give more information
-        ' about why not.
-        If (bSuccess = False) Then
-            lastErr = Marshal.GetLastWin32Error()
-        End If ' If print did not succeed.
         Return bSuccess
     End Function ' SendBytesToPrinter()
 
