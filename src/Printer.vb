@@ -123,8 +123,7 @@ Public Class Printer
         ' Create a BinaryReader on the file.
         Dim br As New BinaryReader(fs)
         Try
-            ' Dim an array of bytes large enough to hold the file's contents.
-            Dim bytes As Byte() = New Byte(CInt(fs.Length - 1)) {}
+            Dim bytes As Byte()
             Dim bSuccess As Boolean = False
             ' Your unmanaged pointer.
             Dim pUnmanagedBytes As New IntPtr(0)
